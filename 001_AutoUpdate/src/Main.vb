@@ -44,6 +44,10 @@ Module Main
     Public SelectedUpdateMode As UpdateMode = UpdateMode.Automated
     Public g_SelfUpdate As Boolean = False
 
+    Public Sub Main()
+        StartUpdateProcess()
+    End Sub
+
     Public Enum DebugType
         Header
         Data
@@ -110,11 +114,11 @@ Module Main
 
         'here we check for an old instance (as we need to rename the executing file (for automated updates)
         WriteDebug(DebugType.Data, "Checking for Old instances of update applications...")
-        If File.Exists(Replace(Application.ExecutablePath.ToUpper, ".EXE", ".OLD")) Then
+        If File.Exists(Replace(Application.ExecutablePath, ".EXE", ".OLD", , , CompareMethod.Text)) Then
             'Delete this old instance.
-            WriteDebug(DebugType.Data, "Removing old update application: " & Replace(Application.ExecutablePath, ".EXE", ".OLD"))
+            WriteDebug(DebugType.Data, "Removing old update application: " & Replace(Application.ExecutablePath, ".EXE", ".OLD", , , CompareMethod.Text))
             Try
-                File.Delete(Replace(Application.ExecutablePath.ToUpper, ".EXE", ".OLD"))
+                File.Delete(Replace(Application.ExecutablePath, ".EXE", ".OLD", , , CompareMethod.Text))
             Catch Ex As Exception
                 strErrorMessages &= Ex.Message
             End Try
@@ -659,13 +663,13 @@ Module Main
         Dim strFileName As String = ZipFileName
         Dim objNewVersionFile As StreamWriter
 
-        'fix the filename
-        strFileName = strFileName.ToUpper.Replace(".SKZ", ".VER")
+        'fix the filename: only the name is upper-cased, as GetPackVersion reads it
+        strFileName = strFileName.Substring(strFileName.LastIndexOf("\") + 1).ToUpper.Replace(".SKZ", ".VER")
         strFileName = strFileName.ToUpper.Replace(".SCZ", ".VER")
         strFileName = strFileName.ToUpper.Replace(".LNZ", ".VER")
 
         Try
-            objNewVersionFile = File.CreateText(strFileName)
+            objNewVersionFile = File.CreateText(ZipFileName.Substring(0, ZipFileName.LastIndexOf("\") + 1) & strFileName)
             objNewVersionFile.WriteLine(strNewVersion)
             objNewVersionFile.Flush()
             objNewVersionFile.Close()
