@@ -554,10 +554,10 @@ Public Class frmUpdates
         If Not File Is Nothing And Not m_IsLoading Then
             If (bFirstInstall = True Or File.CurrentVersion.ToUpper() = "NOT INSTALLED") And File.IsFirstTimeInstallComponent = True And e.NewValue = CheckState.Unchecked Then
                 e.NewValue = e.CurrentValue
-                ' Mono's ListView takes no changed NewValue: tick the item again once this event is over.
-                ListView.BeginInvoke(New MethodInvoker(Sub() ListView.Items(e.Index).Checked = True))
                 strError = String.Format("The component '{0}' is required and must be installed on a first time installation.", File.ReleaseName)
                 MsgBox(strError, MsgBoxStyle.Information, "Item is a required component")
+                ' Mono's ListView takes no changed NewValue: tick the item again once this event is over.
+                ListView.BeginInvoke(New MethodInvoker(Sub() ListView.Items(e.Index).Checked = True))
             End If
         End If
 

@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmSkinnableWindow
-    Inherits VorTechS.Skinner.SkinnerForm
+    Inherits CalraTra.Skinner.SkinnerForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -1,6 +1,6 @@
 Option Explicit On 
 
-Imports VorTechS.Skinner
+Imports CalraTra.Skinner
 Imports System.Drawing
 Imports System.Xml.XPath
 Imports System.IO
@@ -230,6 +230,7 @@ Public Class frmSkinnableWindow
             AddHandler m_SelectorObject.MouseDown, AddressOf SelectorObject_MouseDown
             AddHandler m_SelectorObject.MouseUp, AddressOf SelectorObject_MouseUp
             AddHandler m_SelectorObject.MouseEnter, AddressOf SelectorObject_MouseEnter
+            AddHandler m_SelectorObject.MouseLeave, AddressOf SelectorObject_MouseLeave
 
         End If
 
