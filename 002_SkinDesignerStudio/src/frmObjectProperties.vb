@@ -23,7 +23,7 @@ Public Class frmObjectProperties
     Public Sub DisplayProperties(ByVal ObjectKey As String, ByVal SelectInList As Boolean)
         For Each entry As KeyValuePair(Of String, SkinComponent) In cmbObjectList.Items
             If String.Compare(entry.Value.ObjectKey, ObjectKey, True) = 0 Then
-                pgProperties.SelectedObject = entry.Value
+                If pgProperties.SelectedObject Is entry.Value Then pgProperties.Refresh() Else pgProperties.SelectedObject = entry.Value
                 If SelectInList Then cmbObjectList.SelectedItem = entry
             End If
         Next
