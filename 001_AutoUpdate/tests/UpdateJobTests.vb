@@ -106,3 +106,77 @@ Public Class UpdateJobTests
         End Using
     End Sub
 End Class
+
+Public Class UpdateWindowTests
+    Private Shared Function Offer(ByVal ParamArray Files() As CalraTra.ZIPUtils.UpdateFile) As Collection
+        Dim list As New Collection
+        For Each f As CalraTra.ZIPUtils.UpdateFile In Files
+            f.RequiresUpdate = True
+            list.Add(f)
+        Next
+        Return list
+    End Function
+
+    <Fact>
+    Public Sub CancelInProgressWindow_StopsTheInstall()
+        Using site As New UpdateSite()
+            site.Publish("Updates/UpdateInfo.txt", site.Entry("Player", "1.0.0.2", "Player.zip", "Player.txt"))
+            site.Package("Player.zip", "Player.txt", "player")
+            ' The package download goes to a proxy that never answers, until the user cancels.
+            Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            silent.Start()
+            Dim header As String = Nothing
+            UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
+                                                   Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://" & silent.LocalEndpoint.ToString())
+                                                   UpdateSite.WhenOpen(Of frmUpdateProgress)(Sub(p) p.btnCancel.PerformClick())
+                                                   f.btnUpgrade.PerformClick()
+                                                   header = f.lblHeader.Text
+                                               End Sub)
+
+            StartUpdateProcess()
+
+            silent.Stop()
+            Assert.Equal("Upgrade Cancelled!", header)
+            Assert.False(File.Exists(Path.Combine(site.InstallPath, "Player.txt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FirstInstall_RequiredComponentCannotBeUnticked()
+        Dim required As New CalraTra.ZIPUtils.UpdateFile With {.ReleaseName = "Player", .ReleaseVersion = "1.0.0.1", .CurrentVersion = "Not Installed", .IsFirstTimeInstallComponent = True}
+        Dim notRequired As New CalraTra.ZIPUtils.UpdateFile With {.ReleaseName = "Skin", .ReleaseVersion = "1.0.0.1", .CurrentVersion = "Not Installed"}
+        Dim window As New frmUpdates
+        Dim ticks() As Boolean = Nothing
+        Dim told As Func(Of Boolean) = Nothing
+        UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
+                                               told = UpdateSite.AnswerMessage("Item is a required component", "OK")
+                                               f.lvwUpdates.Items(0).Checked = False
+                                               f.lvwUpdates.Items(1).Checked = False
+                                               UpdateSite.WhenOpen(Of frmUpdates)(Sub(after)
+                                                                                      ticks = after.lvwUpdates.Items.Cast(Of ListViewItem).Select(Function(i) i.Checked).ToArray
+                                                                                      after.Close()
+                                                                                  End Sub)
+                                           End Sub)
+        window.InitialiseFirstInstall()
+
+        window.PerformUpdates(2, Offer(required, notRequired))
+
+        Assert.True(told())
+        Assert.Equal({True, False}, ticks)
+        Assert.False(window.btnCancel.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub BetaLink_JoinsTheBetaProgram_UnderTheSettingThatIsRead()
+        SaveSetting("FenmeVan Media Manager", "Beta Program", "Joined", "False")
+        bIncludeBetaFiles = False
+        Dim window As New frmUpdates
+        UpdateSite.WhenOpen(Of frmUpdates)(Sub(f) f.BetaLink.GetType.GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.BetaLink, {New LinkLabelLinkClickedEventArgs(f.BetaLink.Links(0))}))
+
+        Dim status As Integer = window.PerformUpdates(1, Offer(New CalraTra.ZIPUtils.UpdateFile With {.ReleaseName = "Player", .CurrentVersion = "1.0"}))
+
+        Assert.Equal(UpdateStatus.Status_BetaSettingSwitched, CType(status, UpdateStatus))
+        Assert.Equal("TRUE", GetSetting("FenmeVan Media Manager", "Beta Program", "Joined", "False").ToUpper)
+        SaveSetting("FenmeVan Media Manager", "Beta Program", "Joined", "False")
+    End Sub
+End Class
