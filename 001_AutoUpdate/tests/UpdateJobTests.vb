@@ -108,6 +108,10 @@ Public Class UpdateJobTests
 End Class
 
 Public Class UpdateWindowTests
+    Public Sub New()
+        UpdateSite.StopAnswering()
+    End Sub
+
     Private Shared Function Offer(ByVal ParamArray Files() As CalraTra.ZIPUtils.UpdateFile) As Collection
         Dim list As New Collection
         For Each f As CalraTra.ZIPUtils.UpdateFile In Files

@@ -56,8 +56,11 @@ Public Class UpdateSite
     ''' <summary>
     ''' Once a visible form that matches is open on this thread's message loop, acts on it.
     ''' </summary>
+    Private Shared ReadOnly m_Answers As New List(Of System.Windows.Forms.Timer)
+
     Public Shared Sub WhenOpen(ByVal Match As Func(Of Form, Boolean), ByVal Action As Action(Of Form))
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 50}
+        m_Answers.Add(timer)
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms
                                        If f.Visible AndAlso Match(f) Then
@@ -86,7 +89,16 @@ Public Class UpdateSite
         Return Function() shown
     End Function
 
+    ''' <summary>
+    ''' Drops the answers that an earlier test left waiting.
+    ''' </summary>
+    Public Shared Sub StopAnswering()
+        m_Answers.ForEach(Sub(t) t.Dispose())
+        m_Answers.Clear()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        StopAnswering()
         m_Server.Stop()
         Directory.Delete(InstallPath, True)
         If Directory.Exists(Path.Combine(Application.StartupPath, "Backup")) Then Directory.Delete(Path.Combine(Application.StartupPath, "Backup"), True)
