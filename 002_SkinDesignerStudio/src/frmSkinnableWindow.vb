@@ -516,10 +516,11 @@ Public Class frmSkinnableWindow
     End Property
 
     Private Sub frmSkinnableWindow_ResizeEnd(ByVal sender As Object, _
-        ByVal e As System.EventArgs) Handles Me.ResizeEnd
+        ByVal e As System.EventArgs) Handles Me.ResizeEnd, Me.SizeChanged
 
         ' Stores the outer window size as the skin size. This is skipped while loading and when
-        ' maximized or minimized, so those sizes are never saved.
+        ' maximized or minimized, so those sizes are never saved. Mono raises no ResizeEnd for an
+        ' MDI child resized with the mouse, so SizeChanged runs this too.
         If Not m_FormLoading And Not m_Skinner.IsLoading Then
             Dim item As SkinComponent = m_Skinner.GetLayoutObject("SkinDimensions0")
             If Not item Is Nothing Then
