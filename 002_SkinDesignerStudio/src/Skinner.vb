@@ -68,6 +68,10 @@ Namespace Global.CalraTra.Skinner
         Public WindowLayout As New Collection
         Public IsLoading As Boolean = False
 
+        ''' <summary>
+        ''' In design mode a click on a skinned control goes to the registered object selector. Behaviours are
+        ''' carried out by no caller here (the design window only announces them), so the second flag changes nothing.
+        ''' </summary>
         Public Sub New(ByVal DesignMode As Boolean, ByVal RunBehaviours As Boolean)
             m_DesignMode = DesignMode
         End Sub
