@@ -18,6 +18,7 @@ Namespace Global.CalraTra.ZIPUtils
         ''' first copied under AppPath\Backup\(TimeStamp)\(install folder). Returns "" or the error text.
         ''' </summary>
         Public Function Unzip(ByVal AppPath As String, ByVal ZipFile As String, ByVal InstallPath As String, ByVal BackupFiles As Boolean, ByVal UpgradeFile As UpdateFile, ByVal TimeStamp As Date, ByVal ProgressForm As Object) As String
+            Dim strEntryPath As String
             Dim strTarget As String
             Dim strBackup As String
             Dim intPosition As Integer = 0
@@ -27,11 +28,12 @@ Namespace Global.CalraTra.ZIPUtils
                 Using archive As ZipArchive = Compression.ZipFile.OpenRead(ZipFile)
                     For Each entry As ZipArchiveEntry In archive.Entries
                         intPosition += 1
-                        strTarget = InstallPath & entry.FullName.Replace("/", "\")
+                        strEntryPath = entry.FullName.Replace("/", "\")
+                        strTarget = InstallPath & strEntryPath
                         EnsureFilePathExists(strTarget)
                         If entry.Name > "" Then
                             If BackupFiles And File.Exists(strTarget) Then
-                                strBackup = AppPath & "\Backup\" & Format(TimeStamp, "yyyy-MM-dd HH-mm-ss") & "\" & UpgradeFile.InstallTo.Trim("\"c) & "\" & entry.FullName.Replace("/", "\")
+                                strBackup = AppPath & "\Backup\" & Format(TimeStamp, "yyyy-MM-dd HH-mm-ss") & "\" & UpgradeFile.InstallTo.Trim("\"c) & "\" & strEntryPath
                                 EnsureFilePathExists(strBackup)
                                 File.Copy(strTarget, strBackup, True)
                             End If

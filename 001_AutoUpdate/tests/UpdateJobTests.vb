@@ -92,7 +92,7 @@ Public Class UpdateJobTests
                                                    f.btnUpgrade.PerformClick()
                                                End Sub)
             StartUpdateProcess()
-            GetType(AutoUpdate.Main).GetField("m_UpdatedFiles", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New Collection)
+            UpdateSite.NewRun()
             Dim offered As Boolean = False
             UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
                                                    offered = True

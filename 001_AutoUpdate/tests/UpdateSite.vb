@@ -21,10 +21,16 @@ Public Class UpdateSite
         Directory.CreateDirectory(InstallPath)
         m_Server = UpdateServer.UpdateServer.Start(Www, 0)
         WebRequest.DefaultWebProxy = New WebProxy("http://" & m_Server.LocalEndpoint.ToString())
-        ' Each check starts as a new run of the program does.
-        GetType(AutoUpdate.Main).GetField("m_UpdatedFiles", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Collection)
+        NewRun()
         AutoUpdate.Main.SelectedUpdateMode = AutoUpdate.Main.UpdateMode.Manual
         SaveSetting("FenmeVan Media Manager", "Beta Program", "Joined", BetaJoined.ToString)
+    End Sub
+
+    ''' <summary>
+    ''' The next check starts as a new run of the program does, with no update entries from an earlier one.
+    ''' </summary>
+    Public Shared Sub NewRun()
+        GetType(AutoUpdate.Main).GetField("m_UpdatedFiles", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Collection)
     End Sub
 
     ''' <summary>
