@@ -560,9 +560,9 @@ Module Main
 
                     If LocalVersion.FileMajorPart < ReqVer(VERSION_MAJOR) Then
                         Ret = True
-                    ElseIf LocalVersion.FileMinorPart < ReqVer(VERSION_MINOR) Then
+                    ElseIf LocalVersion.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso LocalVersion.FileMinorPart < ReqVer(VERSION_MINOR) Then
                         Ret = True
-                    ElseIf LocalVersion.FileBuildPart < ReqVer(VERSION_BUILD) Then
+                    ElseIf LocalVersion.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso LocalVersion.FileMinorPart = ReqVer(VERSION_MINOR) AndAlso LocalVersion.FileBuildPart < ReqVer(VERSION_BUILD) Then
                         Ret = True
                     End If
 
@@ -593,9 +593,9 @@ Module Main
                     If versionInfo.FileVersion <> "" Then
                         If versionInfo.FileMajorPart < ReqVer(VERSION_MAJOR) Then
                             Ret = True
-                        ElseIf versionInfo.FileMinorPart < ReqVer(VERSION_MINOR) Then
+                        ElseIf versionInfo.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso versionInfo.FileMinorPart < ReqVer(VERSION_MINOR) Then
                             Ret = True
-                        ElseIf versionInfo.FilePrivatePart < ReqVer(VERSION_BUILD) Then
+                        ElseIf versionInfo.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso versionInfo.FileMinorPart = ReqVer(VERSION_MINOR) AndAlso versionInfo.FilePrivatePart < ReqVer(VERSION_BUILD) Then
                             Ret = True
                         End If
 

@@ -225,6 +225,9 @@ Public Class frmUpdates
             End If
 
             If lngUpgradePacksFailed > 0 Then
+                ' Mono's LinkLabel draws and hit-tests right-aligned text outside its bounds: align it left.
+                lblMoreInfo.TextAlign = ContentAlignment.TopLeft
+                lblMoreInfo.Visible = True
                 lblMoreInfo_LinkClicked(lblMoreInfo, Nothing)
                 Me.Show()
             Else
@@ -409,6 +412,8 @@ Public Class frmUpdates
                     strExceptionError = "Failed to download source ZIP: " & UpgradeFile.FileName.Trim()
 
                 End If
+            Else
+                strExceptionError = "Download cancelled: " & UpgradeFile.FileName.Trim()
             End If
         Catch ex As Exception
             strExceptionError = ex.ToString()

@@ -14,9 +14,13 @@ Public Class UpdateJobTests
         Using site As New UpdateSite(BetaJoined:=True)
             ' Only the mirror (/updates/) has the listings: the first host answers 404.
             site.Publish("updates/UpdateInfo.txt", "// comment, with, commas", site.Entry("Player", "1.0.0.2", "Player.zip", "Player.txt", True), "too,few,fields",
-                         site.Entry("Classic Skin", "1.2.0.3", "Classic.SKZ", "Classic.SKZ"))
+                         site.Entry("Classic Skin", "1.2.0.3", "Classic.SKZ", "Classic.SKZ"), site.Entry("Orange Skin", "1.5.0.3", "Orange.SKZ", "Orange.SKZ"),
+                         site.Entry("Tool", "0.9.0.5", "Tool.zip", "Tool.exe"))
             site.Publish("updates/BetaUpdateInfo.txt", "BETA FILES LISTING", site.Entry("Notes", "2.0.0.1", "Notes.zip", "Notes.txt"))
             File.WriteAllText(Path.Combine(site.InstallPath, "CLASSIC.VER"), "1.2.0.1")
+            ' Newer in a higher part, older in a lower one: the pack 2.0.0.0, the program file 1.0.0.0.
+            File.WriteAllText(Path.Combine(site.InstallPath, "ORANGE.VER"), "2.0.0.0")
+            File.Copy(GetType(AutoUpdate.Main).Assembly.Location, Path.Combine(site.InstallPath, "Tool.exe"))
             Dim listed() As String = Nothing
             UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
                                                    listed = Rows(f)
@@ -58,13 +62,14 @@ Public Class UpdateJobTests
             site.Package("Classic.SKZ", "Classic/", "", "Classic/skin.txt", "new skin")
             Directory.CreateDirectory(Path.Combine(site.InstallPath, "Classic"))
             File.WriteAllText(Path.Combine(site.InstallPath, "Classic", "skin.txt"), "old skin")
-            Dim report As String = Nothing, errors As String = Nothing
+            Dim report As String = Nothing, errors As String = Nothing, detailsLink As Boolean = False
             UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
                                                    f.chkBackupfiles.Checked = True
                                                    f.btnUpgrade.PerformClick()
                                                    UpdateSite.WhenOpen(Of frmUpdates)(Sub(done)
                                                                                           report = done.lblUpdateAvailable.Text
                                                                                           errors = done.txtErrors.Text
+                                                                                          detailsLink = done.lblMoreInfo.Visible
                                                                                           done.btnUpgrade.PerformClick()
                                                                                       End Sub)
                                                End Sub)
@@ -75,6 +80,7 @@ Public Class UpdateJobTests
             Assert.True(askedToStart())
             Assert.Equal("Upgraded: 1, Failed: 1", report)
             Assert.StartsWith("Missing " & site.Id & ": ", errors)
+            Assert.True(detailsLink)
             Assert.Equal("new skin", File.ReadAllText(Path.Combine(site.InstallPath, "Classic", "skin.txt")))
             Assert.Equal("1.2.0.3", File.ReadAllText(Path.Combine(site.InstallPath, "CLASSIC.VER")).Trim)
             Dim backup As String = Directory.GetFiles(Path.Combine(Application.StartupPath, "Backup"), "skin.txt", SearchOption.AllDirectories).Single(Function(f) f.Contains(site.InstallTo))
@@ -129,18 +135,21 @@ Public Class UpdateWindowTests
             ' The package download goes to a proxy that never answers, until the user cancels.
             Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             silent.Start()
-            Dim header As String = Nothing
+            Dim header As String = Nothing, report As String = Nothing
             UpdateSite.WhenOpen(Of frmUpdates)(Sub(f)
                                                    Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://" & silent.LocalEndpoint.ToString())
                                                    UpdateSite.WhenOpen(Of frmUpdateProgress)(Sub(p) p.btnCancel.PerformClick())
                                                    f.btnUpgrade.PerformClick()
                                                    header = f.lblHeader.Text
+                                                   report = f.lblUpdateAvailable.Text
+                                                   f.btnUpgrade.PerformClick()
                                                End Sub)
 
             StartUpdateProcess()
 
             silent.Stop()
             Assert.Equal("Upgrade Cancelled!", header)
+            Assert.Equal("Successfully upgraded 0 file(s)", report)
             Assert.False(File.Exists(Path.Combine(site.InstallPath, "Player.txt")))
         End Using
     End Sub
