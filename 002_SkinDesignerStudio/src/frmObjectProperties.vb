@@ -49,6 +49,8 @@ Public Class frmObjectProperties
             item.WindowObject.SetBounds(item.Left, item.Top, item.Width, item.Height)
             item.WindowObject.ForeColor = item.ForeColor
             window.Skinning.ApplySkinItemImage(item, item.WindowObject)
+            ' The selected component's overlay follows it to its new bounds.
+            If item Is window.SelectedSkinItem Then window.DisplaySelector(window.Skinning, window.SelectedObject.Name)
         End If
         pgProperties.Refresh()
         _StudioForm.EnableSave()

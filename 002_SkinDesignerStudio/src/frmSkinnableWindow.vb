@@ -181,6 +181,8 @@ Public Class frmSkinnableWindow
             frmTarget.SetSelectedWindow(m_WindowName)
             If Not m_Locked And Not m_SelectedObject Is Nothing Then
                 frmTarget.EnableDelete(True)
+            Else
+                frmTarget.EnableDelete(False)
             End If
         Else
             frmTarget.EnableDelete(False)
@@ -479,7 +481,6 @@ Public Class frmSkinnableWindow
             End If
             Dim frmTarget As frmStudio = CType(Me.ParentForm, frmStudio)
             frmTarget.EnableSave()
-            frmTarget.PropertiesWindow.DisplayProperties(CStr(sender.tag), True)
             Dim item As SkinComponent = m_Skinner.GetLayoutObject(sender.tag)
             If Not item Is Nothing Then
                 item.WindowObject.Left = sender.left
@@ -494,8 +495,15 @@ Public Class frmSkinnableWindow
                 item.Width = item.WindowObject.Width
                 item.Height = item.WindowObject.Height
             End If
+            frmTarget.PropertiesWindow.DisplayProperties(CStr(sender.tag), True)
 
         End If
+    End Sub
+    Private Sub frmSkinnableWindow_ControlAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlAdded
+        ' Each component's own control, loaded or pasted, takes the overlay's hover handlers too.
+        If e.Control Is m_SelectorObject Then Exit Sub
+        AddHandler e.Control.MouseEnter, AddressOf SelectorObject_MouseEnter
+        AddHandler e.Control.MouseLeave, AddressOf SelectorObject_MouseLeave
     End Sub
     Private Sub SelectorObject_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         'Resizing portion for Stop

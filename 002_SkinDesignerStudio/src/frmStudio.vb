@@ -221,6 +221,9 @@ Public Class frmStudio
     End Sub
 
     Private Sub mnuLock_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLock.Click
-        If Not m_SelectedWindow Is Nothing Then m_SelectedWindow.Locked = mnuLock.Checked
+        If m_SelectedWindow Is Nothing Then Exit Sub
+        m_SelectedWindow.Locked = mnuLock.Checked
+        ' Locking drops the selection's overlay and Delete; unlocking gives them back.
+        If Not m_SelectedWindow.SelectedObject Is Nothing Then m_SelectedWindow.DisplaySelector(m_SelectedWindow.Skinning, m_SelectedWindow.SelectedObject.Name)
     End Sub
 End Class

@@ -181,9 +181,9 @@ Module modGlobals
 
         If strReturnLocation > "" Then
             EnsureFilePathExists(Application.StartupPath & "\" & strReturnLocation)
-            ' The case-insensitive comparison stops a file from being copied onto itself. Any
-            ' other existing copy is overwritten.
-            If SoundFileName.ToUpper <> Application.StartupPath.ToUpper & "\" & strReturnLocation.ToUpper Then
+            ' The case-insensitive comparison, whatever the separators, stops a file from being copied
+            ' onto itself. Any other existing copy is overwritten.
+            If SoundFileName.Replace("/", "\").ToUpper <> (Application.StartupPath & "\" & strReturnLocation).Replace("/", "\").ToUpper Then
                 If System.IO.File.Exists(SoundFileName) = True Then
                     System.IO.File.Copy(SoundFileName, Application.StartupPath & "\" & strReturnLocation, True)
                 End If

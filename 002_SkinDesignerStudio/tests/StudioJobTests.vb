@@ -54,6 +54,9 @@ Public Class StudioJobTests
             DesignSession.Raise(window.Controls("PlayButton"), "OnClick", EventArgs.Empty)
             Dim overlay As Label = DesignSession.Overlay(window)
             Dim item As SkinComponent = window.Skinning.GetLayoutObject("PlayButton4")
+            ' What the grid showed when it was last refreshed (Mono's Refresh selects its object again).
+            Dim shownLeft As Integer = 0
+            AddHandler session.Studio.PropertiesWindow.pgProperties.SelectedObjectsChanged, Sub() shownLeft = item.Left
 
             ' Grabbed at (10, 10) inside the overlay, with the pointer then at (110, 90) in the window.
             DesignSession.Mouse(overlay, "OnMouseMove", 10, 10)
@@ -64,6 +67,7 @@ Public Class StudioJobTests
 
             Assert.Equal(New Point(100, 80), overlay.Location)
             Assert.Equal(New Rectangle(100, 80, 64, 48), window.Controls("PlayButton").Bounds)
+            Assert.Equal(100, shownLeft)
             Assert.Equal({100, 80}, {item.Left, item.Top})
             Assert.True(session.Studio.mnuSave.Enabled)
             Assert.True(window.PropertiesChanged)
@@ -136,10 +140,14 @@ Public Class StudioJobTests
     End Sub
 
     <Fact>
-    Public Sub LockedWindow_ShowsPropertiesButNoOverlay_AndNoDelete()
+    Public Sub LockedWindow_ShowsPropertiesButNoOverlay_AndNoDelete_UntilUnlocked()
         Using session As New DesignSession
             Dim window As frmSkinnableWindow = session.Open()
+            DesignSession.Raise(window.Controls("HomeLink"), "OnClick", EventArgs.Empty)
             session.Studio.mnuLock.PerformClick()
+
+            Assert.Null(DesignSession.Overlay(window))
+            Assert.False(session.Studio.mnuEditDelete.Enabled)
 
             DesignSession.Raise(window.Controls("PlayButton"), "OnClick", EventArgs.Empty)
 
@@ -148,16 +156,25 @@ Public Class StudioJobTests
             Assert.Null(DesignSession.Overlay(window))
             Assert.False(session.Studio.mnuEditDelete.Enabled)
             Assert.False(session.Studio.mnuEditCut.Enabled)
+
+            session.Studio.mnuLock.PerformClick()
+
+            Assert.Equal(window.Controls("PlayButton").Bounds, DesignSession.Overlay(window).Bounds)
+            Assert.True(session.Studio.mnuEditDelete.Enabled)
         End Using
     End Sub
 
-    Private Shared Sub EditInGrid(ByVal Studio As frmStudio, ByVal PropertyName As String, ByVal Value As Object)
-        Dim grid As PropertyGrid = Studio.PropertiesWindow.pgProperties
-        Dim entry As GridItem = grid.SelectedGridItem
+    Private Shared Function GridEntry(ByVal Studio As frmStudio, ByVal PropertyName As String) As GridItem
+        Dim entry As GridItem = Studio.PropertiesWindow.pgProperties.SelectedGridItem
         Do While Not entry.Parent Is Nothing
             entry = entry.Parent
         Loop
-        entry = entry.GridItems.Cast(Of GridItem).SelectMany(Function(g) If(g.GridItems.Count > 0, g.GridItems.Cast(Of GridItem), {g})).First(Function(g) g.Label = PropertyName)
+        Return entry.GridItems.Cast(Of GridItem).SelectMany(Function(g) If(g.GridItems.Count > 0, g.GridItems.Cast(Of GridItem), {g})).First(Function(g) g.Label = PropertyName)
+    End Function
+
+    Private Shared Sub EditInGrid(ByVal Studio As frmStudio, ByVal PropertyName As String, ByVal Value As Object)
+        Dim grid As PropertyGrid = Studio.PropertiesWindow.pgProperties
+        Dim entry As GridItem = GridEntry(Studio, PropertyName)
         Dim old As Object = entry.PropertyDescriptor.GetValue(grid.SelectedObject)
         entry.PropertyDescriptor.SetValue(grid.SelectedObject, Value)
         DesignSession.Raise(grid, "OnPropertyValueChanged", New PropertyValueChangedEventArgs(entry, old))
@@ -176,9 +193,12 @@ Public Class StudioJobTests
             File.WriteAllText(sound, "RIFF")
 
             EditInGrid(session.Studio, "Left", 33)
+            Assert.Equal(window.Controls("HomeLink").Bounds, DesignSession.Overlay(window).Bounds)
             EditInGrid(session.Studio, "ForeColor", Color.Red)
             EditInGrid(session.Studio, "ImageFile", picked)
             EditInGrid(session.Studio, "MouseOver_SoundFile", sound)
+            ' The copy beside the program, picked again, is left as it is.
+            EditInGrid(session.Studio, "MouseOver_SoundFile", Application.StartupPath & "/" & session.SkinName & "_ding.wav")
 
             Dim item As SkinComponent = window.Skinning.GetLayoutObject("HomeLink3")
             Assert.Equal(33, window.Controls("HomeLink").Left)
@@ -187,7 +207,7 @@ Public Class StudioJobTests
             Assert.True(File.Exists(session.SkinFolder & "\" & session.SkinName & "_pick.png"))
             Assert.NotNull(window.Controls("HomeLink").BackgroundImage)
             Assert.Equal(session.SkinName & "_ding.wav", item.MouseOver_SoundFile)
-            Assert.True(File.Exists(Application.StartupPath & "\" & item.MouseOver_SoundFile))
+            Assert.Equal("RIFF", File.ReadAllText(Application.StartupPath & "\" & item.MouseOver_SoundFile))
             Assert.True(session.Studio.mnuSave.Enabled)
             File.Delete(Application.StartupPath & "\" & item.MouseOver_SoundFile)
         End Using
@@ -197,23 +217,26 @@ Public Class StudioJobTests
     Public Sub Hover_DrawsAndClearsTheBorder_ShowsResizeCursors_AndPressAnnouncesBehaviours()
         Using session As New DesignSession
             Dim window As frmSkinnableWindow = session.Open()
-            Dim play As Control = window.Controls("PlayButton")
-            DesignSession.Raise(play, "OnClick", EventArgs.Empty)
-            Dim corner As Func(Of Color) = Function()
-                                               Using image As New Bitmap(play.Width, play.Height)
-                                                   play.DrawToBitmap(image, New Rectangle(0, 0, play.Width, play.Height))
-                                                   Return image.GetPixel(0, 0)
-                                               End Using
-                                           End Function
+            Dim corner As Func(Of Control, Integer) = Function(c)
+                                                          Using image As New Bitmap(c.Width, c.Height)
+                                                              c.DrawToBitmap(image, New Rectangle(0, 0, c.Width, c.Height))
+                                                              Return image.GetPixel(0, 0).ToArgb
+                                                          End Using
+                                                      End Function
+            DesignSession.Raise(window.Controls("PlayButton"), "OnClick", EventArgs.Empty)
+            session.Studio.mnuEditCopy.PerformClick()
+            session.Studio.mnuEditPasteAs.PerformClick()
+            DesignSession.Raise(window, "OnClick", EventArgs.Empty)
 
-            DesignSession.Raise(DesignSession.Overlay(window), "OnMouseEnter", EventArgs.Empty)
-            Assert.Equal(Color.Red.ToArgb, corner().ToArgb)
-            DesignSession.Raise(DesignSession.Overlay(window), "OnMouseLeave", EventArgs.Empty)
-            Assert.NotEqual(Color.Red.ToArgb, corner().ToArgb)
-
+            ' Components that are not selected, loaded from the file and pasted, are hovered directly.
+            For Each hovered As Control In {window.Controls("PlayButton"), window.Controls("PlayButton_1")}
+                DesignSession.Raise(hovered, "OnMouseEnter", EventArgs.Empty)
+                Assert.Equal(Color.Red.ToArgb, corner(hovered))
+                DesignSession.Raise(hovered, "OnMouseLeave", EventArgs.Empty)
+                Assert.NotEqual(Color.Red.ToArgb, corner(hovered))
+            Next
             For Each sizer As String In {"ResizeCorner", "ResizeBottom", "ResizeRight"}
-                DesignSession.Raise(window.Controls(sizer), "OnClick", EventArgs.Empty)
-                DesignSession.Raise(DesignSession.Overlay(window), "OnMouseEnter", EventArgs.Empty)
+                DesignSession.Raise(window.Controls(sizer), "OnMouseEnter", EventArgs.Empty)
             Next
             Assert.Equal({Cursors.SizeNWSE, Cursors.SizeNS, Cursors.SizeWE}, {window.Controls("ResizeCorner").Cursor, window.Controls("ResizeBottom").Cursor, window.Controls("ResizeRight").Cursor})
 
