@@ -24,7 +24,8 @@ Module ShellStandIn
             arguments = PathName.Substring(position + 1)
         End If
         program = program.Replace("\", IO.Path.DirectorySeparatorChar)
-        If Found(program) IsNot Nothing Then program = IO.Path.GetFullPath(Found(program))
+        Dim located As String = Found(program)
+        If located IsNot Nothing Then program = IO.Path.GetFullPath(located)
         Dim started As Process = Process.Start(New ProcessStartInfo(program, arguments) With {.UseShellExecute = False})
         If Wait Then started.WaitForExit(Timeout)
         Return started.Id

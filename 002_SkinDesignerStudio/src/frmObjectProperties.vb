@@ -50,7 +50,7 @@ Public Class frmObjectProperties
             item.WindowObject.ForeColor = item.ForeColor
             window.Skinning.ApplySkinItemImage(item, item.WindowObject)
             ' The selected component's overlay follows it to its new bounds.
-            If item Is window.SelectedSkinItem Then window.DisplaySelector(window.Skinning, window.SelectedObject.Name)
+            If item Is window.SelectedSkinItem Then window.RedisplaySelector()
         End If
         pgProperties.Refresh()
         _StudioForm.EnableSave()

@@ -179,11 +179,7 @@ Public Class frmSkinnableWindow
         If Not m_SelectedObject Is Nothing Then
             frmTarget.PropertiesWindow.DisplayProperties(CStr(m_SelectedObject.Tag), True)
             frmTarget.SetSelectedWindow(m_WindowName)
-            If Not m_Locked And Not m_SelectedObject Is Nothing Then
-                frmTarget.EnableDelete(True)
-            Else
-                frmTarget.EnableDelete(False)
-            End If
+            frmTarget.EnableDelete(Not m_Locked)
         Else
             frmTarget.EnableDelete(False)
         End If
@@ -237,6 +233,12 @@ Public Class frmSkinnableWindow
         End If
 
 
+    End Sub
+    ''' <summary>
+    ''' Shows the selection again as the lock allows: its overlay at its control's bounds, and Delete.
+    ''' </summary>
+    Friend Sub RedisplaySelector()
+        If Not m_SelectedObject Is Nothing Then DisplaySelector(m_Skinner, m_SelectedObject.Name)
     End Sub
     Private Sub RemoveSelectorObject()
         If Not m_SelectorObject Is Nothing Then

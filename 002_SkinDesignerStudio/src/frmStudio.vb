@@ -224,6 +224,6 @@ Public Class frmStudio
         If m_SelectedWindow Is Nothing Then Exit Sub
         m_SelectedWindow.Locked = mnuLock.Checked
         ' Locking drops the selection's overlay and Delete; unlocking gives them back.
-        If Not m_SelectedWindow.SelectedObject Is Nothing Then m_SelectedWindow.DisplaySelector(m_SelectedWindow.Skinning, m_SelectedWindow.SelectedObject.Name)
+        m_SelectedWindow.RedisplaySelector()
     End Sub
 End Class
