@@ -558,11 +558,7 @@ Module Main
 
                     End If
 
-                    If LocalVersion.FileMajorPart < ReqVer(VERSION_MAJOR) Then
-                        Ret = True
-                    ElseIf LocalVersion.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso LocalVersion.FileMinorPart < ReqVer(VERSION_MINOR) Then
-                        Ret = True
-                    ElseIf LocalVersion.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso LocalVersion.FileMinorPart = ReqVer(VERSION_MINOR) AndAlso LocalVersion.FileBuildPart < ReqVer(VERSION_BUILD) Then
+                    If New Version(LocalVersion.FileMajorPart, LocalVersion.FileMinorPart, LocalVersion.FileBuildPart) < New Version(ReqVer(VERSION_MAJOR), ReqVer(VERSION_MINOR), ReqVer(VERSION_BUILD)) Then
                         Ret = True
                     End If
 
@@ -591,11 +587,7 @@ Module Main
                     vUpdateFile.CurrentVersion = versionInfo.FileMajorPart & "." & versionInfo.FileMinorPart & ".0." & versionInfo.FilePrivatePart
 
                     If versionInfo.FileVersion <> "" Then
-                        If versionInfo.FileMajorPart < ReqVer(VERSION_MAJOR) Then
-                            Ret = True
-                        ElseIf versionInfo.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso versionInfo.FileMinorPart < ReqVer(VERSION_MINOR) Then
-                            Ret = True
-                        ElseIf versionInfo.FileMajorPart = ReqVer(VERSION_MAJOR) AndAlso versionInfo.FileMinorPart = ReqVer(VERSION_MINOR) AndAlso versionInfo.FilePrivatePart < ReqVer(VERSION_BUILD) Then
+                        If New Version(versionInfo.FileMajorPart, versionInfo.FileMinorPart, versionInfo.FilePrivatePart) < New Version(ReqVer(VERSION_MAJOR), ReqVer(VERSION_MINOR), ReqVer(VERSION_BUILD)) Then
                             Ret = True
                         End If
 
