@@ -131,6 +131,8 @@ Public Class FileCopy
         Dim bBuffer() As Byte
         Dim iBytesRead As Integer
         Dim LocalFile As Boolean = False
+        Dim RStream As Stream = Nothing
+        Dim fs As FileStream = Nothing
         If _sourceURL = "" Then Throw New InvalidOperationException("No Source URL specified")
         If _destPath = "" Then Throw New InvalidOperationException("No Destination Path specified")
 
@@ -163,6 +165,7 @@ Public Class FileCopy
                     lRequest = CType(HttpWebRequest.Create(_sourceURL), HttpWebRequest)
                     lResponse = CType(lRequest.GetResponse, HttpWebResponse)
                 Catch ex As Exception
+                    Throw
                 End Try
             End Try
 
@@ -170,8 +173,8 @@ Public Class FileCopy
 
             ChangeStatus(DownLoadStatus.Connected)
 
-            Dim RStream As Stream = lResponse.GetResponseStream
-            Dim fs As New FileStream(_destPath, FileMode.Create, FileAccess.Write)
+            RStream = lResponse.GetResponseStream
+            fs = New FileStream(_destPath, FileMode.Create, FileAccess.Write)
 
 
             ReDim bBuffer(BlockSize - 1)
@@ -192,6 +195,12 @@ Public Class FileCopy
             ChangeStatus(DownLoadStatus.Completed)
 
         Catch ex As Exception
+            If Not RStream Is Nothing Then RStream.Close()
+            Try
+                ' Closing lets go of the file even when the write that failed left data it can't flush.
+                If Not fs Is Nothing Then fs.Close()
+            Catch
+            End Try
             _ErrorException = ex
             ChangeStatus(DownLoadStatus.ErrorOccured)
         End Try
@@ -212,7 +221,7 @@ Public Class FileCopy
 
     Public ReadOnly Property DisplayText() As String
         Get
-            Return CStr(CDbl(_displayText))
+            Return _displayText
         End Get
     End Property
     Public Delegate Sub StatusChangedEventHandler(ByRef sender As FileCopy, ByVal OldStatus As DownLoadStatus, ByVal NewStatus As DownLoadStatus)

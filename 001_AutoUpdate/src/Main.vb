@@ -382,7 +382,7 @@ Module Main
             End If
         End If
 
-        strFileContent &= vbNewLine
+        If strFileContent > "" Then strFileContent &= vbNewLine
 
         'Build beta version info, if it exists & not null.
         If File.Exists(GetUpatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt") Then

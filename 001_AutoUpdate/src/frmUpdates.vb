@@ -13,6 +13,7 @@ Public Class frmUpdates
 
     Private vProgress As frmUpdateProgress
     Private m_FileComplete As Boolean
+    Private m_DownloadError As Exception
     Private m_Cancel As Boolean
 
     Private Enum ErrorDisplayState
@@ -283,7 +284,7 @@ Public Class frmUpdates
         fiUpgradeFile = New FileInfo(UpgradeFile.FileName)
         fiServiceFile = New FileInfo(UpgradeFile.DownloadURL.Substring(UpgradeFile.DownloadURL.LastIndexOf("/")))
 
-        If fiUpgradeFile.Extension.ToUpper() = "SKZ" Then
+        If fiUpgradeFile.Extension.ToUpper() = ".SKZ" Then
             strDownloadFile = GetUpatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".SKZ"
         Else
             If fiServiceFile.Extension.ToUpper() = ".SVC" Then
@@ -297,13 +298,15 @@ Public Class frmUpdates
             DownloadURI = New Uri(UpgradeFile.DownloadURL)
 
             m_FileComplete = False
+            m_DownloadError = Nothing
 
 
             ' Start the download in an asynchronous task.
             Try
                 wMugWeb.DownloadFileAsync(DownloadURI, strDownloadFile)
             Catch ex As Exception
-                strExceptionError = ex.ToString()
+                m_DownloadError = ex
+                m_FileComplete = True
             End Try
 
             Do While Not (m_FileComplete Or m_Cancel)
@@ -311,8 +314,8 @@ Public Class frmUpdates
             Loop
 
             If Not m_Cancel Then
-                ' We should now have the ZIP downloaded.  Extract
-                If File.Exists(strDownloadFile) Then
+                ' We should now have the ZIP downloaded, unless the download failed.  Extract
+                If File.Exists(strDownloadFile) And m_DownloadError Is Nothing Then
 
                     ' If the file is the AutoUpdate.EXE we want to extract the file but if we do it now
                     ' the file will already be in use.  Rename the existing file to AutoUpdate.OLD to get around this.
@@ -409,10 +412,11 @@ Public Class frmUpdates
                         File.Delete(strDownloadFile)
                     End If
                 Else
-                    strExceptionError = "Failed to download source ZIP: " & UpgradeFile.FileName.Trim()
+                    strExceptionError = "Failed to download source ZIP: " & UpgradeFile.FileName.Trim() & If(m_DownloadError Is Nothing, "", " (" & m_DownloadError.Message & ")")
 
                 End If
             Else
+                wMugWeb.CancelAsync()
                 strExceptionError = "Download cancelled: " & UpgradeFile.FileName.Trim()
             End If
         Catch ex As Exception
@@ -444,7 +448,8 @@ Public Class frmUpdates
     End Sub
 
     Private Sub wMugWeb_DownloadFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles wMugWeb.DownloadFileCompleted
-        ' The file is complete.  
+        ' The file is complete, or the download failed.
+        m_DownloadError = e.Error
         m_FileComplete = True
     End Sub
 

@@ -31,6 +31,22 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub FileCopy_AFailedWrite_IsReported_AndLetsGoOfTheDestination()
+        Dim source As String = Path.GetTempFileName()
+        File.WriteAllBytes(source, New Byte(99999) {})
+        Dim copier As New AutoUpdate.FileCopy With {.SourceURL = source, .DestPath = "/dev/full"}
+
+        copier.DownloadFile("")
+
+        Assert.Equal(AutoUpdate.FileCopy.DownLoadStatus.ErrorOccured, copier.Status)
+        Assert.IsAssignableFrom(Of IOException)(copier.ErrorDescription)
+        ' Mono refuses this process a second, exclusive open while the copy still holds the file.
+        Using exclusive As New FileStream("/dev/full", FileMode.Open, FileAccess.Write, FileShare.None)
+        End Using
+        File.Delete(source)
+    End Sub
+
+    <Fact>
     Public Sub IniFile_WritesIntoItsSection_AndReadsBackOrTheDefault()
         Dim path As String = IO.Path.GetTempFileName()
         File.WriteAllLines(path, {"[Player_1.0]", "Suppressed=False", "", "[Skin_2.0]", "Other=1"})

@@ -79,7 +79,7 @@ Public Class UpdateJobTests
 
             Assert.True(askedToStart())
             Assert.Equal("Upgraded: 1, Failed: 1", report)
-            Assert.StartsWith("Missing " & site.Id & ": ", errors)
+            Assert.StartsWith("Missing " & site.Id & ": Failed to download source ZIP: Missing.txt", errors)
             Assert.True(detailsLink)
             Assert.Equal("new skin", File.ReadAllText(Path.Combine(site.InstallPath, "Classic", "skin.txt")))
             Assert.Equal("1.2.0.3", File.ReadAllText(Path.Combine(site.InstallPath, "CLASSIC.VER")).Trim)
@@ -147,6 +147,12 @@ Public Class UpdateWindowTests
 
             StartUpdateProcess()
 
+            ' The cancelled download has let go of its connection: what it sent ends.
+            Using pending As Net.Sockets.TcpClient = silent.AcceptTcpClient()
+                pending.ReceiveTimeout = 5000
+                Do While pending.GetStream().Read(New Byte(1023) {}, 0, 1024) > 0
+                Loop
+            End Using
             silent.Stop()
             Assert.Equal("Upgrade Cancelled!", header)
             Assert.Equal("Successfully upgraded 0 file(s)", report)
