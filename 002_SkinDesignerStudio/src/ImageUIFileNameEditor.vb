@@ -46,9 +46,10 @@ Public Class ImageUIFilenameEditor
         ' A Nothing value leaves the name empty. A value that is not a string throws here.
         openFileDialog.FileName = CType(value, String)
 
-        Dim filter As FileDialogFilterAttribute = CType(context.PropertyDescriptor.Attributes(GetType(ImageFileDialogFilterAttribute)), FileDialogFilterAttribute)
+        Dim filter As ImageFileDialogFilterAttribute = CType(context.PropertyDescriptor.Attributes(GetType(ImageFileDialogFilterAttribute)), ImageFileDialogFilterAttribute)
 
         openFileDialog.Filter = "All Image Files|*.bmp;*.gif;*.jpg;*.jpeg;*.png;*.ico;*.emf;*.wmf|Bitmap files|*.bmp|JPG File|*.jpg;*.jpeg"
+        If Not filter Is Nothing Then openFileDialog.Filter = filter.Filter
 
 
         ' On cancel the original value is returned, so the property is not changed.

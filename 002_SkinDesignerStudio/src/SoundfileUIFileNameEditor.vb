@@ -45,6 +45,7 @@ Public Class SoundfileUIFilenameEditor
         Dim filter As FileDialogFilterAttribute = CType(context.PropertyDescriptor.Attributes(GetType(FileDialogFilterAttribute)), FileDialogFilterAttribute)
 
         openFileDialog.Filter = "WAV Sound Files|*.wav"
+        If Not filter Is Nothing Then openFileDialog.Filter = filter.Filter
 
 
         ' If the dialog is cancelled, the incoming value is returned unchanged.

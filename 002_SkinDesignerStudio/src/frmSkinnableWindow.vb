@@ -137,8 +137,8 @@ Public Class frmSkinnableWindow
             controlCollection = sourceObject.Controls
         ElseIf TypeOf sourceObject Is ToolStripDropDownButton Then
             Dim button As ToolStripDropDownButton = CType(sourceObject, ToolStripDropDownButton)
-            ' Drop-down items are searched only when AllowDrop is True.
-            If button.AllowDrop = True Then
+            ' Drop-down items are searched when the button has any.
+            If button.HasDropDownItems Then
                 controlCollection = button.DropDownItems
             End If
         ElseIf TypeOf sourceObject Is ToolStrip Then
@@ -243,6 +243,7 @@ Public Class frmSkinnableWindow
     Private Sub RemoveSelectorObject()
         If Not m_SelectorObject Is Nothing Then
             Me.Controls.Remove(m_SelectorObject)
+            m_SelectorObject.Dispose()
             m_SelectorObject = Nothing
         End If
     End Sub
@@ -261,6 +262,7 @@ Public Class frmSkinnableWindow
     Private Sub ClearSelection()
         If Not m_SelectorObject Is Nothing Then
             Me.Controls.Remove(m_SelectorObject)
+            m_SelectorObject.Dispose()
             m_SelectorObject = Nothing
         End If
     End Sub
@@ -342,10 +344,10 @@ Public Class frmSkinnableWindow
                     'Lock mouse to object
                     Dim dx As Integer = PointToClient(MousePosition).X - sender.Location.X
                     Dim dy As Integer = PointToClient(MousePosition).Y - sender.Location.Y
-                    Dim dw As Integer = ClientSize.Width - (sender.Width - dx)
-                    Dim dh As Integer = ClientSize.Height - (sender.height - dy)
-                    ' Confines the pointer, in screen coordinates, to part of the client area
-                    ' while the button is held. This only happens when the item has a
+                    Dim dw As Integer = ClientSize.Width - sender.Width
+                    Dim dh As Integer = ClientSize.Height - sender.height
+                    ' Confines the pointer, in screen coordinates, to where the overlay stays inside
+                    ' the client area while the button is held. This only happens when the item has a
                     ' WindowObject, and MouseUp clears the clip.
                     Cursor.Clip = RectangleToScreen(New Rectangle(dx, dy, dw, dh))
                 End If

@@ -56,12 +56,12 @@ Module modGlobals
 
     ''' <summary>
     ''' True only when the mouse Y is exactly on the bottom edge and X lies between left and right
-    ''' inclusive.
+    ''' inclusive, the mouse taken in the coordinates of the control's parent.
     ''' </summary>
     Public Function DoSizeHeight(ByVal Sender As Object) As Boolean
         Dim intOffsetX As Integer, intOffsetY As Integer
         Dim blnResult As Boolean = False
-        Dim dMousePos As New Point(System.Windows.Forms.Control.MousePosition)
+        Dim dMousePos As Point = Sender.Parent.PointToClient(System.Windows.Forms.Control.MousePosition)
         Dim dStartPoint As New Point(Sender.left, Sender.top + Sender.height)
         Dim dEndPoint As New Point(Sender.left + Sender.width, Sender.top + Sender.height)
         intOffsetX = System.Windows.Forms.Control.MousePosition.X - Sender.Location.X
@@ -75,11 +75,11 @@ Module modGlobals
     End Function
     ''' <summary>
     ''' True only when the mouse X is exactly on the right edge and Y lies between top and bottom
-    ''' inclusive.
+    ''' inclusive, the mouse taken in the coordinates of the control's parent.
     ''' </summary>
     Public Function DoSizeWidth(ByVal Sender As Object) As Boolean
         Dim blnResult As Boolean = False
-        Dim dMousePos As New Point(System.Windows.Forms.Control.MousePosition)
+        Dim dMousePos As Point = Sender.Parent.PointToClient(System.Windows.Forms.Control.MousePosition)
         Dim dStartPoint As New Point(Sender.left + Sender.width, Sender.top)
         Dim dEndPoint As New Point(Sender.left + Sender.width, Sender.top + Sender.height)
         If dMousePos.X = dStartPoint.X And dMousePos.Y >= dStartPoint.Y And dMousePos.Y <= dEndPoint.Y Then

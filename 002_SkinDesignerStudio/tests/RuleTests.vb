@@ -30,6 +30,61 @@ Public Class RuleTests
         IO.File.Delete(file)
     End Sub
 
+    Private Class FramedPicture
+        <ImageFileDialogFilter("PNG|*.png")> Public Property Picture As String = "a.png"
+    End Class
+
+    <Fact>
+    Public Sub ImageEditor_OpensItsDialogForAPropertyWithItsOwnFilter_AndKeepsTheValueOnCancel()
+        Using grid As New PropertyGrid With {.SelectedObject = New FramedPicture}
+            Dim entry As GridItem = grid.SelectedGridItem
+            Dim asked As Boolean = False
+            Using answer As New Timer With {.Interval = 50}
+                AddHandler answer.Tick, Sub()
+                                            For Each f As Form In Application.OpenForms
+                                                If f.Visible And f.Text = "Select the image to use" Then
+                                                    asked = True
+                                                    f.Close()
+                                                    Exit For
+                                                End If
+                                            Next
+                                        End Sub
+                answer.Start()
+
+                Assert.Equal("a.png", New ImageUIFilenameEditor().EditValue(entry, entry, "a.png"))
+            End Using
+            Assert.True(asked)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectionSearch_ReachesAnItemInsideADropDownButton()
+        Using window As New frmSkinnableWindow
+            Dim strip As New ToolStrip With {.Name = "Strip"}
+            Dim button As New ToolStripDropDownButton With {.Name = "Menu"}
+            Dim item As New ToolStripMenuItem With {.Name = "Equaliser"}
+            button.DropDownItems.Add(item)
+            strip.Items.Add(button)
+            window.Controls.Add(strip)
+
+            Assert.Same(item, window.GetChildControls(window, "EQUALISER"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EdgeTests_FindThePointerOnTheEdge_InAWindowAwayFromTheScreenOrigin()
+        Using window As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(200, 150)}
+            Dim box As New Panel With {.Bounds = New Rectangle(10, 20, 50, 30)}
+            window.Controls.Add(box)
+            window.Show()
+
+            Cursor.Position = window.PointToScreen(New Point(30, 50))
+            Assert.Equal({True, False}, {DoSizeHeight(box), DoSizeWidth(box)})
+            Cursor.Position = window.PointToScreen(New Point(60, 35))
+            Assert.Equal({False, True}, {DoSizeHeight(box), DoSizeWidth(box)})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub LocationHelpers_KeepTheLastFolder_StripLayoutExtensions_AndCopyFilesOnce()
         Assert.Equal("Skins\Blue", GenericLocation("C:\App\Skins", "Blue"))
