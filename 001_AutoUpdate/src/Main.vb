@@ -653,7 +653,7 @@ Module Main
     ''' <remarks></remarks>
     Public Function WritePackVersion(ByVal ZipFileName As String, ByVal InstallLocation As String, ByVal strNewVersion As String) As String
         Dim strFileName As String = ZipFileName
-        Dim objNewVersionFile As StreamWriter
+        Dim objNewVersionFile As StreamWriter = Nothing
 
         'fix the filename: only the name is upper-cased, as GetPackVersion reads it
         strFileName = strFileName.Substring(strFileName.LastIndexOf("\") + 1).ToUpper.Replace(".SKZ", ".VER")
@@ -667,6 +667,11 @@ Module Main
             objNewVersionFile.Close()
             WritePackVersion = ""
         Catch ex As Exception
+            Try
+                ' Closing lets go of the file even when the write that failed left data it can't flush.
+                If Not objNewVersionFile Is Nothing Then objNewVersionFile.Close()
+            Catch
+            End Try
             WritePackVersion = ex.ToString
         End Try
     End Function
