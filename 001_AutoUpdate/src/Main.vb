@@ -109,8 +109,8 @@ Module Main
 
         WriteDebug(DebugType.Header)
         WriteDebug(DebugType.Data, "Application startup path is: " & Application.StartupPath & "\")
-        WriteDebug(DebugType.Data, "Updates storage path is: " & GetUpatesDirectory())
-        EnsureFilePathExists(GetUpatesDirectory())
+        WriteDebug(DebugType.Data, "Updates storage path is: " & GetUpdatesDirectory())
+        EnsureFilePathExists(GetUpdatesDirectory())
 
         'here we check for an old instance (as we need to rename the executing file (for automated updates)
         WriteDebug(DebugType.Data, "Checking for Old instances of update applications...")
@@ -227,10 +227,10 @@ Module Main
     Private Sub CheckShortcut()
         Dim strStartMenuDirectory As String
         Dim WshShell As IWshRuntimeLibrary.IWshShell_Class
-        Dim shortcut As IWshRuntimeLibrary.IWshShortcut_Class
+        Dim shortcutBetaLeave As IWshRuntimeLibrary.IWshShortcut_Class
         Dim BetashortcutExe As IWshRuntimeLibrary.IWshShortcut_Class
         Dim installer As IWshRuntimeLibrary.IWshShortcut_Class
-        Dim shortcutBetaLeave As IWshRuntimeLibrary.IWshShortcut_Class
+        Dim shortcutRelease As IWshRuntimeLibrary.IWshShortcut_Class
         Dim shortcutBetaJoin As IWshRuntimeLibrary.IWshShortcut_Class
 
         'get to the start menu items.
@@ -262,19 +262,19 @@ Module Main
                 If File.Exists(strStartMenuDirectory & "\Download and Install FenmeVan Media Manager.lnk") Then File.Delete(strStartMenuDirectory & "\Download and Install FenmeVan Media Manager.lnk")
                 If File.Exists(Application.StartupPath & "\FenmeVan Media Manager.exe") Then
 
-                    shortcutBetaLeave = WshShell.CreateShortcut(strStartMenuDirectory & "\FenmeVan Media Manager.lnk")
+                    shortcutRelease = WshShell.CreateShortcut(strStartMenuDirectory & "\FenmeVan Media Manager.lnk")
 
                     If File.Exists(Application.StartupPath & "\AutoUpdate.exe") Then
-                        shortcutBetaLeave.TargetPath = Application.StartupPath & "\AutoUpdate.exe"
+                        shortcutRelease.TargetPath = Application.StartupPath & "\AutoUpdate.exe"
                     Else
-                        shortcutBetaLeave.TargetPath = Application.StartupPath & "\FenmeVan Media Manager.exe"
+                        shortcutRelease.TargetPath = Application.StartupPath & "\FenmeVan Media Manager.exe"
                     End If
-                    shortcutBetaLeave.WorkingDirectory = Application.StartupPath & "\"
-                    shortcutBetaLeave.Description = "FenmeVan Media Manager"
-                    shortcutBetaLeave.IconLocation = Application.StartupPath & "\FenmeVan Media Manager.exe"
-                    shortcutBetaLeave.Arguments = "/RELEASE"
+                    shortcutRelease.WorkingDirectory = Application.StartupPath & "\"
+                    shortcutRelease.Description = "FenmeVan Media Manager"
+                    shortcutRelease.IconLocation = Application.StartupPath & "\FenmeVan Media Manager.exe"
+                    shortcutRelease.Arguments = "/RELEASE"
                     Try
-                        shortcutBetaLeave.Save()
+                        shortcutRelease.Save()
                     Catch ex As Exception
                     End Try
                 End If
@@ -312,15 +312,15 @@ Module Main
                     Catch ex As Exception
                     End Try
                 Else
-                    shortcut = WshShell.CreateShortcut(strStartMenuDirectory & "\Leave the FenmeVan Media Manager Beta Program.lnk")
+                    shortcutBetaLeave = WshShell.CreateShortcut(strStartMenuDirectory & "\Leave the FenmeVan Media Manager Beta Program.lnk")
 
-                    shortcut.TargetPath = Application.StartupPath & "\AutoUpdate.exe"
-                    shortcut.WorkingDirectory = Application.StartupPath
-                    shortcut.Description = ""
-                    shortcut.IconLocation = Application.StartupPath & "\AutoUpdate.exe"
-                    shortcut.Arguments = "/LEAVEBETA"
+                    shortcutBetaLeave.TargetPath = Application.StartupPath & "\AutoUpdate.exe"
+                    shortcutBetaLeave.WorkingDirectory = Application.StartupPath
+                    shortcutBetaLeave.Description = ""
+                    shortcutBetaLeave.IconLocation = Application.StartupPath & "\AutoUpdate.exe"
+                    shortcutBetaLeave.Arguments = "/LEAVEBETA"
                     Try
-                        shortcut.Save()
+                        shortcutBetaLeave.Save()
                     Catch ex As Exception
                     End Try
                 End If
@@ -341,7 +341,7 @@ Module Main
         Dim strFileContent As String = ""
         Dim OldFiles() As String
 
-        OldFiles = Directory.GetFiles(GetUpatesDirectory(), "*.txt")
+        OldFiles = Directory.GetFiles(GetUpdatesDirectory(), "*.txt")
         For Each OldFile As String In OldFiles
             'delete this old file.
             Try
@@ -354,29 +354,29 @@ Module Main
         'Build the basic version info
         Downloader.Referer = "FenmeVan Media Manager AutoUpdate v" & Application.ProductVersion
         Downloader.SourceURL = VersionFile
-        Downloader.DestPath = GetUpatesDirectory() & "\UpdateInfo_" & fileIdentifier & ".txt"
+        Downloader.DestPath = GetUpdatesDirectory() & "\UpdateInfo_" & fileIdentifier & ".txt"
         Downloader.DownloadFile("", "", "", 4096)
         If Downloader.Status = FileCopy.DownLoadStatus.ErrorOccured Then
             Downloader.SourceURL = BackupVersionFile
-            Downloader.DestPath = GetUpatesDirectory() & "\UpdateInfo_" & fileIdentifier & ".txt"
+            Downloader.DestPath = GetUpdatesDirectory() & "\UpdateInfo_" & fileIdentifier & ".txt"
             Downloader.DownloadFile("", "", "", 4096)
         End If
         If bIncludeBetaFiles Then
             'download the beta Update Info file.
             Downloader.SourceURL = BetaVersionFile
-            Downloader.DestPath = GetUpatesDirectory() & "\BetaUpdateInfo_" & fileIdentifier & ".txt"
+            Downloader.DestPath = GetUpdatesDirectory() & "\BetaUpdateInfo_" & fileIdentifier & ".txt"
             Downloader.DownloadFile("", "", "", 4096)
             If Downloader.Status = FileCopy.DownLoadStatus.ErrorOccured Then
                 Downloader.SourceURL = BackupBetaVersionFile
-                Downloader.DestPath = GetUpatesDirectory() & "\BetaUpdateInfo_" & fileIdentifier & ".txt"
+                Downloader.DestPath = GetUpdatesDirectory() & "\BetaUpdateInfo_" & fileIdentifier & ".txt"
                 Downloader.DownloadFile("", "", "", 4096)
             End If
         End If
-        If Not File.Exists(GetUpatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt") And Not File.Exists(GetUpatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt") Then
+        If Not File.Exists(GetUpdatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt") And Not File.Exists(GetUpdatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt") Then
             strFileContent = ""
         Else
-            If File.Exists(GetUpatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt") Then
-                objswFileReader = File.OpenText(GetUpatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt")
+            If File.Exists(GetUpdatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt") Then
+                objswFileReader = File.OpenText(GetUpdatesDirectory() & "UpdateInfo_" & fileIdentifier & ".txt")
                 strFileContent &= objswFileReader.ReadToEnd()
                 objswFileReader.Close()
             End If
@@ -385,8 +385,8 @@ Module Main
         If strFileContent > "" Then strFileContent &= vbNewLine
 
         'Build beta version info, if it exists & not null.
-        If File.Exists(GetUpatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt") Then
-            objswFileReader = File.OpenText(GetUpatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt")
+        If File.Exists(GetUpdatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt") Then
+            objswFileReader = File.OpenText(GetUpdatesDirectory() & "BetaUpdateInfo_" & fileIdentifier & ".txt")
             strFileContent &= objswFileReader.ReadToEnd()
             objswFileReader.Close()
         End If
@@ -708,7 +708,7 @@ Module Main
     Public Function EnsureFilePathExists(ByVal FullPathAndFileName As String) As Boolean
         Dim intPointer As Long
         Dim intLoopTo As Integer
-        Dim strLooptSubs() As String
+        Dim strLoopSubs() As String
         Dim strBuildPath As String = ""
         Dim strUniversalBit As String = ""
         Dim strRelativeBit As String = ""
@@ -728,11 +728,11 @@ Module Main
         End If
 
 
-        strLooptSubs = strRelativeBit.Split("\")
-        intLoopTo = UBound(strLooptSubs) - 1
+        strLoopSubs = strRelativeBit.Split("\")
+        intLoopTo = UBound(strLoopSubs) - 1
 
-        For intPointer = LBound(strLooptSubs) To intLoopTo
-            strBuildPath = strBuildPath & strLooptSubs(intPointer) & "\"
+        For intPointer = LBound(strLoopSubs) To intLoopTo
+            strBuildPath = strBuildPath & strLoopSubs(intPointer) & "\"
             If Not Directory.Exists(strBuildPath) Then
                 Directory.CreateDirectory(strBuildPath)
             End If
@@ -741,7 +741,7 @@ Module Main
         EnsureFilePathExists = Directory.Exists(strBuildPath)
     End Function
 
-    Public Function GetUpatesDirectory() As String
+    Public Function GetUpdatesDirectory() As String
         Dim strTempPath As String
 
         strTempPath = My.Computer.FileSystem.SpecialDirectories.MyDocuments

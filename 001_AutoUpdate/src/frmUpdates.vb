@@ -28,7 +28,7 @@ Public Class frmUpdates
 
     Private intUpgradeStatus As UpdateStatus
 
-    Private updateIniFile As New IniFile(GetUpatesDirectory() + "AvailableUpdates.INI")
+    Private updateIniFile As New IniFile(GetUpdatesDirectory() + "AvailableUpdates.INI")
     Private bFirstInstall As Boolean = False
 
     Private m_IsLoading As Boolean = False ' when true ignores event handling for checking
@@ -285,12 +285,12 @@ Public Class frmUpdates
         fiServiceFile = New FileInfo(UpgradeFile.DownloadURL.Substring(UpgradeFile.DownloadURL.LastIndexOf("/")))
 
         If fiUpgradeFile.Extension.ToUpper() = ".SKZ" Then
-            strDownloadFile = GetUpatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".SKZ"
+            strDownloadFile = GetUpdatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".SKZ"
         Else
             If fiServiceFile.Extension.ToUpper() = ".SVC" Then
-                strDownloadFile = GetUpatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".SVC"
+                strDownloadFile = GetUpdatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".SVC"
             Else
-                strDownloadFile = GetUpatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".ZIP"
+                strDownloadFile = GetUpdatesDirectory() & fiUpgradeFile.Name.Replace(fiUpgradeFile.Extension, "") & ".ZIP"
             End If
         End If
 
