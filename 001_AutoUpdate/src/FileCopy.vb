@@ -161,12 +161,8 @@ Public Class FileCopy
                 'If Converstion to FileWebRequest failed.. try HTTP webrequest
                 AppendToLog(LogDir, LogFile, "Download attempt 2 (HTTPWebRequest): " & _sourceURL)
 
-                Try
-                    lRequest = CType(HttpWebRequest.Create(_sourceURL), HttpWebRequest)
-                    lResponse = CType(lRequest.GetResponse, HttpWebResponse)
-                Catch ex As Exception
-                    Throw
-                End Try
+                lRequest = CType(HttpWebRequest.Create(_sourceURL), HttpWebRequest)
+                lResponse = CType(lRequest.GetResponse, HttpWebResponse)
             End Try
 
             _size = lResponse.ContentLength

@@ -554,7 +554,7 @@ Module Main
                         'MAJOR.MINOR  format
                         LocalVersion.FileMajorPart = CLng(versionparts(0))
                         LocalVersion.FileMinorPart = CLng(versionparts(1))
-                        LocalVersion.FileBuildPart = CLng("0")
+                        LocalVersion.FileBuildPart = 0
 
                     End If
 

@@ -70,9 +70,6 @@ Public Class frmUpdates
     Private Sub DisplayUpdates()
         Dim File As UpdateFile
         Dim LVItem As ListViewItem
-        Dim vFontStyle As FontStyle
-        vFontStyle = Nothing
-        vFontStyle = FontStyle.Regular
 
         m_IsLoading = True
 
