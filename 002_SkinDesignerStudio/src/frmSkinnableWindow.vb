@@ -297,7 +297,7 @@ Public Class frmSkinnableWindow
         ByVal e As System.EventArgs) Handles Me.Load
         ' Once the form has loaded, register the custom selector display function
         m_FormLoading = True
-        m_Skinner.SetDelegate(Skinner.SkinnerDelegateType.OnClick_ObjectSelector, DirectCast(m_DisplaySelector, Object))
+        m_Skinner.SetDelegate(Skinner.SkinnerDelegateType.OnClick_ObjectSelector, m_DisplaySelector)
         m_FormLoading = False
     End Sub
     ''' <summary>
@@ -469,8 +469,7 @@ Public Class frmSkinnableWindow
         End If
         If e.Button = MouseButtons.Left And SelectorMousePressed = True Then
             If sender.cursor = Cursors.SizeAll Or Dragging = True Then
-                Dim newPoint As New Drawing.Point
-                newPoint = Me.PointToClient(MousePosition)
+                Dim newPoint As Drawing.Point = Me.PointToClient(MousePosition)
                 newPoint.Offset(MouseX, MouseY)
                 sender.Location = newPoint
             Else

@@ -59,13 +59,10 @@ Module modGlobals
     ''' inclusive, the mouse taken in the coordinates of the control's parent.
     ''' </summary>
     Public Function DoSizeHeight(ByVal Sender As Object) As Boolean
-        Dim intOffsetX As Integer, intOffsetY As Integer
         Dim blnResult As Boolean = False
         Dim dMousePos As Point = Sender.Parent.PointToClient(System.Windows.Forms.Control.MousePosition)
         Dim dStartPoint As New Point(Sender.left, Sender.top + Sender.height)
         Dim dEndPoint As New Point(Sender.left + Sender.width, Sender.top + Sender.height)
-        intOffsetX = System.Windows.Forms.Control.MousePosition.X - Sender.Location.X
-        intOffsetY = System.Windows.Forms.Control.MousePosition.Y - Sender.Location.Y
         If dMousePos.Y = dStartPoint.Y And dMousePos.X >= dStartPoint.X And dMousePos.X <= dEndPoint.X Then
             blnResult = True
         Else
